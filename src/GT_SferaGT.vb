@@ -856,7 +856,7 @@ Public Class GT_SferaGT
                     blad(OstatniKomunikatBledu, Nothing, Nothing, Nothing)
                     System.Windows.Forms.Application.DoEvents()
                 End If
-                result = True
+                result = False
 
             End Try
         End If

@@ -538,9 +538,10 @@ Public Class GT_TwInstynkt
         Dim lRubl As Integer = -1
         Dim zlTwId As Integer
         Dim LPole As String = ""
-        ' Every option, including the product browser (3) and a new product (4), runs only when
-        ' the current symbol exists in the ERP. Otherwise "" is returned and no window is shown.
-        If TwManager.Istnieje(LtwSymbol) Then
+        ' Options 0, 1 and 2 read the current product, so they run only when its symbol exists
+        ' in the ERP; otherwise "" is returned and no window is shown. The product browser (3)
+        ' and a new product (4) run whatever the field holds.
+        If WyborOpcji >= 3 OrElse TwManager.Istnieje(LtwSymbol) Then
             Try
                 ' The Sfera window's visibility is remembered, the window is shown and activated,
                 ' its process is brought to the foreground, and then it is hidden again. The
@@ -661,19 +662,19 @@ Public Class GT_TwInstynkt
                 Case 0
                     lret = LtwSymbol
                     LoTw.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
                     LoTw = Nothing
 
                 Case 1
                     ' A symbol is returned only when the product has an identifier and a symbol.
                     If (Not IsDBNull(LoTw.Identyfikator)) AndAlso (Not IsDBNull(LoTw.Symbol)) Then lret = CStr(LoTw.Symbol)
                     LoTw.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
                     LoTw = Nothing
 
                 Case 2
                     LoTw.Zamknij()
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
+                    If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
                     LoTw = Nothing
 
                 Case 3
@@ -686,7 +687,7 @@ Public Class GT_TwInstynkt
                     If lRubl >= 0 AndAlso (Not IsDBNull(LoTw.Symbol)) AndAlso (Not IsDBNull(LoTw.Identyfikator)) Then
                         lret = CStr(LoTw.Symbol)
                         LoTw.Zamknij()
-                        System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
+                        If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
                         LoTw = Nothing
                     End If
             End Select
