@@ -120,3 +120,46 @@ Public Module Pomoc
         End While
     End Sub
 End Module
+
+''' <summary>
+''' The matching dialog as Form1 opens it, shown without blocking, and the keys its user types.
+''' </summary>
+Public Module Dopasowanie
+    Public Function Wybor(Optional symbol As String = "", Optional nazwa As String = "", Optional cena As Decimal = -1) As wybor_tw
+        Dim w As New wybor_tw With {.SzukanyTwSymbol = symbol, .SzukanyTwNazwa = nazwa, .NowyTowarCena = cena, .NowyTowarVatId = 100002,
+                                    .NowyTowarOpis = "opis z pliku", .NowyTowarUwagi = "uwagi z pliku", .NowyTowarCzyUstawCenaKartotekowa = True, .MagazynId = Program().OSF.MagazynId()}
+        w.Show()
+        Application.DoEvents()
+        Return w
+    End Function
+
+    Public Function Pole(w As Form) As TextBox
+        Return Kontrolka(Of TextBox)(w, "tx_GTNazwa")
+    End Function
+
+    Public Function Lista(w As Form) As ListBox
+        Return Kontrolka(Of ListBox)(w, "sb_symbol_ins")
+    End Function
+
+    Public Sub Pisz(w As wybor_tw, tekst As String)
+        For Each c As Char In tekst
+            w.GTIns.InstynktKeyPress(Pole(w), New KeyPressEventArgs(c))
+            Pole(w).AppendText(c)
+        Next
+    End Sub
+
+    Public Sub Klawisz(w As wybor_tw, k As Keys)
+        w.GTIns.InstynktKeyDown(Pole(w), New KeyEventArgs(k))
+    End Sub
+
+    ''' <summary>
+    ''' Once the ERP window titled tytul is open, akcja fills it in and its button przycisk closes it.
+    ''' </summary>
+    Public Sub WOknie(tytul As String, akcja As Action(Of Form), Optional przycisk As String = "Zamknij")
+        Gdy(Function(f) f.Text = tytul,
+            Sub(f)
+                akcja(f)
+                Kontrolka(Of Button)(f, przycisk).PerformClick()
+            End Sub)
+    End Sub
+End Module
