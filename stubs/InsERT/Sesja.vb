@@ -66,7 +66,7 @@ Public MustInherit Class Modul
     Private conn As SqlConnection
     Private ReadOnly _okno As New Okno
     Private _operatorId As Integer
-    Private _magazynId As Integer
+    Protected _magazynId As Integer
     Private _towary As TowaryManager
 
     ''' <summary>
@@ -150,16 +150,6 @@ Public MustInherit Class Modul
         If conn IsNot Nothing Then conn.Close()
     End Sub
 
-    Protected Property MagazynIdSesji As Integer
-        Get
-            Return _magazynId
-        End Get
-        Set(value As Integer)
-            If Wartosc("SELECT mag_Id FROM sl_Magazyn WHERE mag_Id = @id", "@id", value) Is Nothing Then Throw New ArgumentException("Nie ma magazynu o id " & value)
-            _magazynId = value
-        End Set
-    End Property
-
     Protected ReadOnly Property TowaryManagerSesji As TowaryManager
         Get
             Return _towary
@@ -188,15 +178,19 @@ End Class
 Public Class DkrManager
 End Class
 
-Public Class Subiekt
+''' <summary>
+''' The modules with an active warehouse and products: Subiekt and Navireo.
+''' </summary>
+Public MustInherit Class ModulMagazynowy
     Inherits Modul
 
     Public Property MagazynId As Integer
         Get
-            Return MagazynIdSesji
+            Return _magazynId
         End Get
         Set(value As Integer)
-            MagazynIdSesji = value
+            If Wartosc("SELECT mag_Id FROM sl_Magazyn WHERE mag_Id = @id", "@id", value) Is Nothing Then Throw New ArgumentException("Nie ma magazynu o id " & value)
+            _magazynId = value
         End Set
     End Property
 
@@ -211,6 +205,10 @@ Public Class Subiekt
     Public ReadOnly Property SuDokumentyManager As New SuDokumentyManager
     Public ReadOnly Property FinManager As New FinManager
     Public ReadOnly Property WyciagiBankoweManager As New WyciagiBankoweManager
+End Class
+
+Public Class Subiekt
+    Inherits ModulMagazynowy
 End Class
 
 Public Class Rewizor
@@ -240,7 +238,7 @@ Public Class Gestor
 End Class
 
 Public Class Navireo
-    Inherits Modul
+    Inherits ModulMagazynowy
 
     ''' <summary>
     ''' Logs the operator in by id; an unknown operator throws.
@@ -250,27 +248,7 @@ Public Class Navireo
         If Not Polacz(serwer, baza, autentykacja, uzytkownik, haslo, operatorId) Then Throw New ArgumentException("Nie ma operatora o id " & operatorId)
     End Sub
 
-    Public Property MagazynId As Integer
-        Get
-            Return MagazynIdSesji
-        End Get
-        Set(value As Integer)
-            MagazynIdSesji = value
-        End Set
-    End Property
-
-    Public ReadOnly Property TowaryManager As TowaryManager
-        Get
-            Return TowaryManagerSesji
-        End Get
-    End Property
-
-    Public ReadOnly Property KontrahenciManager As New KontrahenciManager
-    Public ReadOnly Property InwentaryzacjaManager As New InwentaryzacjaManager
     Public ReadOnly Property SzanseSprzedazyManager As New SzanseSprzedazyManager
-    Public ReadOnly Property SuDokumentyManager As New SuDokumentyManager
-    Public ReadOnly Property FinManager As New FinManager
-    Public ReadOnly Property WyciagiBankoweManager As New WyciagiBankoweManager
     Public ReadOnly Property DkrManager As New DkrManager
 End Class
 
