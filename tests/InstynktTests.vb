@@ -17,21 +17,16 @@ Public Class InstynktTests
     End Function
 
     <Fact>
-    Public Sub Sortowanie_po_nazwie_lub_trafnosci_i_liczba_pozycji()
+    Public Sub Podpowiedzi_wedlug_parametrow_dokumentu()
+        ' Sorted by rank or by name, after the procedure has cut the list at dkp_InsxLiczbaPozTw.
         Assert.Equal("TASMA-IZ,LINKA-5", Podpowiedzi("dkp_InsxTwSortuj = 0, dkp_InsxLiczbaPozTw = 2", "ta"))
         Assert.Equal("LINKA-5,TASMA-IZ", Podpowiedzi("dkp_InsxTwSortuj = 1, dkp_InsxLiczbaPozTw = 2", "ta"))
-    End Sub
-
-    <Fact>
-    Public Sub Bez_zerowych_stanow_i_z_rezerwacjami()
+        ' Without zero stock, and then less reservations.
         Assert.Equal("SRUBA-M6,SRUBA-M8", Podpowiedzi("dkp_InsxTwBezZerowych = 1", "śruba"))
         Assert.Equal("SRUBA-M6", Podpowiedzi("dkp_InsxTwBezZerowych = 1, dkp_InsxTwRezerwacje = 1", "śruba"))
         Assert.Equal("", Podpowiedzi("dkp_InsxTwBezZerowych = 1", "linka"))
-    End Sub
-
-    <Fact>
-    Public Sub Slowa_wszystkie_lub_dowolne()
-        Assert.Equal("SRUBA-M8", Podpowiedzi("dkp_InsxTwWarunekAnd = 1", "śruba m8"))
+        ' Every word, or any of them.
+        Assert.Equal("SRUBA-M8", Podpowiedzi("dkp_InsxTwBezZerowych = 0, dkp_InsxTwRezerwacje = 0, dkp_InsxTwWarunekAnd = 1", "śruba m8"))
         Assert.Equal("SRUBA-M6,SRUBA-M8", Podpowiedzi("dkp_InsxTwWarunekAnd = 0", "śruba m8"))
     End Sub
 
