@@ -179,10 +179,25 @@ Public Class DkrManager
 End Class
 
 ''' <summary>
-''' The modules with an active warehouse and products: Subiekt and Navireo.
+''' The modules with products and contractors: Gestor, Subiekt and Navireo.
+''' </summary>
+Public MustInherit Class ModulTowarowy
+    Inherits Modul
+
+    Public ReadOnly Property TowaryManager As TowaryManager
+        Get
+            Return TowaryManagerSesji
+        End Get
+    End Property
+
+    Public ReadOnly Property KontrahenciManager As New KontrahenciManager
+End Class
+
+''' <summary>
+''' The modules with an active warehouse: Subiekt and Navireo.
 ''' </summary>
 Public MustInherit Class ModulMagazynowy
-    Inherits Modul
+    Inherits ModulTowarowy
 
     Public Property MagazynId As Integer
         Get
@@ -194,13 +209,6 @@ Public MustInherit Class ModulMagazynowy
         End Set
     End Property
 
-    Public ReadOnly Property TowaryManager As TowaryManager
-        Get
-            Return TowaryManagerSesji
-        End Get
-    End Property
-
-    Public ReadOnly Property KontrahenciManager As New KontrahenciManager
     Public ReadOnly Property InwentaryzacjaManager As New InwentaryzacjaManager
     Public ReadOnly Property SuDokumentyManager As New SuDokumentyManager
     Public ReadOnly Property FinManager As New FinManager
@@ -225,15 +233,8 @@ Public Class Gratyfikant
 End Class
 
 Public Class Gestor
-    Inherits Modul
+    Inherits ModulTowarowy
 
-    Public ReadOnly Property TowaryManager As TowaryManager
-        Get
-            Return TowaryManagerSesji
-        End Get
-    End Property
-
-    Public ReadOnly Property KontrahenciManager As New KontrahenciManager
     Public ReadOnly Property SzanseSprzedazyManager As New SzanseSprzedazyManager
 End Class
 
