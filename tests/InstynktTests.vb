@@ -12,7 +12,7 @@ Public Class InstynktTests
         Sql("UPDATE dok_Parametr SET " & parametry)
         Using w As wybor_tw = Wybor()
             Pisz(w, tekst)
-            Return If(Lista(w).Visible, String.Join(",", Lista(w).Items.Cast(Of Object).Select(Function(x) CStr(x).Split(" "c)(0))), "")
+            Return String.Join(",", Dopasowanie.Podpowiedzi(w))
         End Using
     End Function
 

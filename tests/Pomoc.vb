@@ -141,6 +141,13 @@ Public Module Dopasowanie
         Return Kontrolka(Of ListBox)(w, "sb_symbol_ins")
     End Function
 
+    ''' <summary>
+    ''' The symbols of the suggestions shown, none when the list is hidden.
+    ''' </summary>
+    Public Function Podpowiedzi(w As Form) As String()
+        Return If(Lista(w).Visible, Lista(w).Items.Cast(Of Object).Select(Function(x) CStr(x).Split(" "c)(0)).ToArray(), {})
+    End Function
+
     Public Sub Pisz(w As wybor_tw, tekst As String)
         For Each c As Char In tekst
             w.GTIns.InstynktKeyPress(Pole(w), New KeyPressEventArgs(c))

@@ -10,15 +10,11 @@ Public Class WyborTwTests
         If w IsNot Nothing AndAlso Not w.IsDisposed Then w.Dispose()
     End Sub
 
-    Private Function Widoczne() As String()
-        Return If(Lista(w).Visible, Lista(w).Items.Cast(Of Object).Select(Function(x) CStr(x).Split(" "c)(0)).ToArray(), {})
-    End Function
-
     <Fact>
     Public Sub Podpowiedzi_strzalki_i_Escape()
         w = Wybor()
         Pisz(w, "ta")
-        Assert.Equal({"LINKA-5", "PILA-300", "TASMA-IZ", "WIERT-5"}, Widoczne())
+        Assert.Equal({"LINKA-5", "PILA-300", "TASMA-IZ", "WIERT-5"}, Podpowiedzi(w))
         Klawisz(w, Keys.Down)
         Klawisz(w, Keys.Down)
         Klawisz(w, Keys.Up)

@@ -67,7 +67,7 @@ Public MustInherit Class Modul
     Private ReadOnly _okno As New Okno
     Private _operatorId As Integer
     Protected _magazynId As Integer
-    Private _towary As TowaryManager
+    Protected _towary As TowaryManager
 
     ''' <summary>
     ''' Connects and finds the operator by name (a String) or id; False when there is none.
@@ -149,12 +149,6 @@ Public MustInherit Class Modul
         _okno.Zamknij()
         If conn IsNot Nothing Then conn.Close()
     End Sub
-
-    Protected ReadOnly Property TowaryManagerSesji As TowaryManager
-        Get
-            Return _towary
-        End Get
-    End Property
 End Class
 
 Public Class KontrahenciManager
@@ -186,7 +180,7 @@ Public MustInherit Class ModulTowarowy
 
     Public ReadOnly Property TowaryManager As TowaryManager
         Get
-            Return TowaryManagerSesji
+            Return _towary
         End Get
     End Property
 

@@ -35,7 +35,7 @@ Module Serwer
                     Select Case typ
                         Case &H12 : Prelogin(odp)
                         Case &H10 : Login(dane, odp)
-                        Case &H1 : Wsad(Encoding.Unicode.GetString(dane, Naglowki(dane), dane.Length - Naglowki(dane)), Nothing, odp, False)
+                        Case &H1 : Wsad(Encoding.Unicode.GetString(dane).Substring(Naglowki(dane) \ 2), Nothing, odp, False)
                         Case &H3 : Rpc(dane, odp)
                         Case &H6 : odp.Done(&H20, 0)
                         Case Else : Exit Do
