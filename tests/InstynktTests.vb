@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The rules of the type-ahead search and of a new product, from dok_Parametr and the data.
 ''' </summary>
+<Collection("Program")>
 Public Class InstynktTests
     Implements IDisposable
 

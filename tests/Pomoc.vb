@@ -13,7 +13,7 @@ Imports System.Data.SqlClient
 ''' window, and acting on the windows that a job opens.
 ''' </summary>
 Public Module Pomoc
-    Private serwer As Process
+    Friend serwer As Process
 
     ''' <summary>
     ''' Starts the SQL Server stand-in once, on a free loopback port with a fresh database, and
@@ -35,7 +35,6 @@ Public Module Pomoc
         Dim dll As String = Directory.GetFiles(Path.Combine(katalog, "stubs", "SqlServer", "bin"), "SqlServer.dll", SearchOption.AllDirectories)(0)
         serwer = Process.Start(New ProcessStartInfo("dotnet", """" & dll & """ " & port & " """ & plik & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
         serwer.StandardOutput.ReadLine()
-        AddHandler AppDomain.CurrentDomain.ProcessExit, Sub() serwer.Kill()
         Ustaw("SqlSerwer", "127.0.0.1," & port)
     End Sub
 
@@ -120,6 +119,19 @@ Public Module Pomoc
         End While
     End Sub
 End Module
+
+''' <summary>
+''' The one collection of every test class: xunit disposes its fixture after the last test, and
+''' that stops the SQL Server stand-in the tests started.
+''' </summary>
+<CollectionDefinition("Program")>
+Public Class KoniecTestow
+    Implements ICollectionFixture(Of KoniecTestow), IDisposable
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        If serwer IsNot Nothing Then serwer.Kill()
+    End Sub
+End Class
 
 ''' <summary>
 ''' The matching dialog as Form1 opens it, shown without blocking, and the keys its user types.

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' Form1: the start from the settings, the import of a positions file, the close.
 ''' </summary>
+<Collection("Program")>
 Public Class ProgramTests
     <Fact>
     Public Sub Start_czyta_ustawienia_i_uruchamia_sesje()

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' GT_SferaGT's session calls against the ERP API stand-in, and the rules they rest on.
 ''' </summary>
+<Collection("Program")>
 Public Class SferaTests
     Private Function Polaczenie() As Wspolne_RALSAZA.StructBazaSQL_NonCOM
         Return Program().Myconn

@@ -1,6 +1,7 @@
 ''' <summary>
 ''' The matching dialog: type-ahead, choosing, and the ERP's product windows.
 ''' </summary>
+<Collection("Program")>
 Public Class WyborTwTests
     Implements IDisposable
 
