@@ -234,18 +234,19 @@ Friend Class Odpowiedz
     ''' COLMETADATA, then a ROW for each row.
     ''' </summary>
     Public Sub Wynik(wynik As Wynik)
+        Dim typy As Integer() = wynik.Typy()
         w.Write(CByte(&H81))
         Krotki(wynik.Kolumny.Count)
         For i As Integer = 0 To wynik.Kolumny.Count - 1
             w.Write(0)
             Krotki(&H9)
-            Tds.PiszTyp(w, wynik.Typy(i))
+            Tds.PiszTyp(w, typy(i))
             BVarchar(wynik.Kolumny(i))
         Next
         For Each wiersz As Object() In wynik.Wiersze
             w.Write(CByte(&HD1))
             For i As Integer = 0 To wiersz.Length - 1
-                Tds.PiszWartosc(w, wynik.Typy(i), wiersz(i))
+                Tds.PiszWartosc(w, typy(i), wiersz(i))
             Next
         Next
     End Sub
