@@ -875,6 +875,7 @@ Public Class GT_SferaGT
     Public Function KhManager() As InsERT.KontrahenciManager
         Dim result As InsERT.KontrahenciManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.KontrahenciManager
 
@@ -896,7 +897,6 @@ Public Class GT_SferaGT
 
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera kontrahentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -916,6 +916,7 @@ Public Class GT_SferaGT
     Public Function TwManager() As InsERT.TowaryManager
         Dim result As InsERT.TowaryManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.TowaryManager
 
@@ -933,7 +934,6 @@ Public Class GT_SferaGT
                 End Select
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera towarów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -953,6 +953,7 @@ Public Class GT_SferaGT
     Public Function InwentaryzacjaManager() As InsERT.InwentaryzacjaManager
         Dim result As InsERT.InwentaryzacjaManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.InwentaryzacjaManager
 
@@ -964,7 +965,6 @@ Public Class GT_SferaGT
                 End If
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -984,6 +984,7 @@ Public Class GT_SferaGT
     Public Function SzansaSprzedManager() As InsERT.SzanseSprzedazyManager
         Dim result As InsERT.SzanseSprzedazyManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.SzanseSprzedazyManager
 
@@ -995,7 +996,6 @@ Public Class GT_SferaGT
                 End If
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -1015,6 +1015,7 @@ Public Class GT_SferaGT
     Public Function DokManager() As InsERT.SuDokumentyManager
         Dim result As InsERT.SuDokumentyManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.SuDokumentyManager
 
@@ -1026,7 +1027,6 @@ Public Class GT_SferaGT
                 End If
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -1046,6 +1046,7 @@ Public Class GT_SferaGT
     Public Function FinManager() As InsERT.FinManager
         Dim result As InsERT.FinManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.FinManager
 
@@ -1063,7 +1064,6 @@ Public Class GT_SferaGT
                 End Select
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -1083,6 +1083,7 @@ Public Class GT_SferaGT
     Public Function WycBankManager() As InsERT.WyciagiBankoweManager
         Dim result As InsERT.WyciagiBankoweManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.WyciagiBankoweManager
 
@@ -1100,7 +1101,6 @@ Public Class GT_SferaGT
                 End Select
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then
@@ -1122,6 +1122,7 @@ Public Class GT_SferaGT
     Public Function DrkManager() As InsERT.DkrManager
         Dim result As InsERT.DkrManager = Nothing
         Try
+            _OstatniKomunikatBledu = ""
             If (CzyNavireo) Then
                 result = LoNav.DkrManager
 
@@ -1136,7 +1137,6 @@ Public Class GT_SferaGT
                 End Select
             End If
 
-            _OstatniKomunikatBledu = ""
         Catch ex As Exception
             _OstatniKomunikatBledu = blad_opis("Błąd ustawienia managera dokumentów. ", ex, Nothing, Nothing, True, False)
             If (LPokazujKomunikaty) Then

@@ -575,6 +575,10 @@ Public Class GT_TwInstynkt
                     LoTw = Nothing
                     Try
                         LoTw = TwManager.DodajTowar()
+                        ' A new product is shown in edit mode, even when a field below fails, so the
+                        ' symbol is returned from the case 1 branch once the user has saved it, and
+                        ' the product is closed there.
+                        LTwParCoWyswietlic = 1
                         ' LPole tracks the field being set, so the error message names the field
                         ' that failed.
                         LPole = "Nazwa"
@@ -625,9 +629,6 @@ Public Class GT_TwInstynkt
                             LoTw.CenaKartotekowa = CenaNowegoTowaru
                         End If
 
-                        ' A new product is shown in edit mode, so the symbol is returned from the
-                        ' case 1 branch once the user has saved it.
-                        LTwParCoWyswietlic = 1
                     Catch ex As Exception
                         blad("Błąd dodania nowego towaru. Problem z: " & LPole, ex, Nothing, Nothing)
                     End Try
@@ -690,6 +691,8 @@ Public Class GT_TwInstynkt
                         If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)
                         LoTw = Nothing
                     End If
+                    If System.Runtime.InteropServices.Marshal.IsComObject(LoTwl) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTwl)
+                    LoTwl = Nothing
             End Select
 
             SferaStatusOknaUstaw(jvss_Windowstatus_przed_wywolaniem)

@@ -61,6 +61,26 @@ Public Class WyborTwTests
     End Sub
 
     <Fact>
+    Public Sub Wstepny_Enter_towaru_ktorego_nie_ma_w_ERP_kasuje_wczesniejszy_wybor()
+        w = Wybor()
+        Pisz(w, "klucz")
+        Klawisz(w, Keys.Enter)
+        Sql("UPDATE tw__Towar SET tw_Id = 107 WHERE tw_Id = 7")
+        Try
+            Pole(w).Clear()
+            Pisz(w, "piła")
+            Assert.Equal({"PILA-300"}, Podpowiedzi(w))
+            Klawisz(w, Keys.Enter)
+            Assert.Equal("PILA-300", Kontrolka(Of Label)(w, "lb_GTSymbol").Text)
+            Kontrolka(Of Button)(w, "bt_ok").PerformClick()
+            Assert.True(w.Visible)
+            Assert.Equal(-1, w.ZnalezionyTwId)
+        Finally
+            Sql("UPDATE tw__Towar SET tw_Id = 7 WHERE tw_Id = 107")
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub Nieznany_symbol_czysci_pole()
         w = Wybor()
         Assert.True(w.GTIns.wpisz_dane_tw("NAKR-M6"))
