@@ -129,7 +129,6 @@ Public Class GT_SferaGT
         Dim GTWersjaOpis As String
 
         Dim Ustawienia As InsERT.Dodatki = New InsERT.Dodatki
-        Dim tb As New System.Data.DataTable
 
         LPokazujKomunikaty = PokazujKomunikaty
         ' Reset on every start so a failed version read cannot leave the value from an earlier

@@ -731,7 +731,7 @@ Public Class GT_TwInstynkt
                 If (Me.UzywajSfery AndAlso LSferaInited) Then
                     lret = SferaWykonaj(1)
                 Else
-                    lret = CStr(LtwSymbol)
+                    lret = LtwSymbol
                     RaiseEvent PoF4(lret)
                 End If
                 Me.ZajetaSfera = False
@@ -822,8 +822,7 @@ Public Class GT_TwInstynkt
     ''' not the database.
     ''' </summary>
     Private Function ZaladujTowary() As Boolean
-        Dim lret As Boolean = sql_Select(LMyConn, True, LTwTowary, "Select tw_id, tw_symbol, tw_nazwa, tw_rodzaj FROM dbo.tw__towar WHERE tw_Zablokowany=0 ORDER BY tw_Symbol", "Błąd odczytu danych towarów", Nothing, 1500, Nothing)
-        Return lret
+        Return sql_Select(LMyConn, True, LTwTowary, "Select tw_id, tw_symbol, tw_nazwa, tw_rodzaj FROM dbo.tw__towar WHERE tw_Zablokowany=0 ORDER BY tw_Symbol", "Błąd odczytu danych towarów", Nothing, 1500, Nothing)
     End Function
 
     Private Function TowaryFindSymbol(ByVal DtLocal As DataTable, ByVal SymbolTowaru As String) As Boolean
@@ -834,12 +833,9 @@ Public Class GT_TwInstynkt
 
     Public Sub InstynktKeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
 
-        Dim LDtTwIn As New DataTable
-        Dim InstVal As String
         Dim lTowSym As String
 
         If Linited Then
-            InstVal = Lsb_Nazwa.Text
             If e.KeyData = Keys.F3 Then
                 ' Product windows are refused while the list is open, because no product has been
                 ' confirmed yet.
