@@ -1118,7 +1118,7 @@ Public Class GT_SferaGT
     ''' DkrManager is available from Navireo and Rewizor only; every other product returns
     ''' Nothing.
     ''' </summary>
-    Public Function DrkManager() As InsERT.DkrManager
+    Public Function DkrManager() As InsERT.DkrManager
         Dim result As InsERT.DkrManager = Nothing
         Try
             _OstatniKomunikatBledu = ""

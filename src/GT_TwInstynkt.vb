@@ -535,7 +535,7 @@ Public Class GT_TwInstynkt
         Dim jvss_Windowstatus_przed_wywolaniem As Boolean
         Dim jvss_ProcesId As Integer
         Dim lret As String = ""
-        Dim lRubl As Integer = -1
+        Dim lWybranyTwId As Integer = -1
         Dim zlTwId As Integer
         Dim LPole As String = ""
         ' Options 0, 1 and 2 read the current product, so they run only when its symbol exists
@@ -679,13 +679,13 @@ Public Class GT_TwInstynkt
                     LoTw = Nothing
 
                 Case 3
-                    ' MultiSelekcja is off, so at most one product is expected. lRubl stays -1
-                    ' when nothing was chosen, and "" is returned.
+                    ' MultiSelekcja is off, so at most one product is expected. lWybranyTwId stays
+                    ' -1 when nothing was chosen, and "" is returned.
                     For Each lTw As Object In LoTwl.ZaznaczoneTowary
                         LoTw = CType(lTw, InsERT.Towar)
-                        lRubl = CInt(LoTw.Identyfikator)
+                        lWybranyTwId = CInt(LoTw.Identyfikator)
                     Next
-                    If lRubl >= 0 AndAlso (Not IsDBNull(LoTw.Symbol)) AndAlso (Not IsDBNull(LoTw.Identyfikator)) Then
+                    If lWybranyTwId >= 0 AndAlso (Not IsDBNull(LoTw.Symbol)) AndAlso (Not IsDBNull(LoTw.Identyfikator)) Then
                         lret = CStr(LoTw.Symbol)
                         LoTw.Zamknij()
                         If System.Runtime.InteropServices.Marshal.IsComObject(LoTw) Then System.Runtime.InteropServices.Marshal.ReleaseComObject(LoTw)

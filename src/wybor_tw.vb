@@ -16,7 +16,7 @@ Public Class wybor_tw
     Public ZnalezionyTwNazwa As String = ""
     Public WithEvents GTIns As New GT_TwInstynkt
 
-    Private Sub wybor_tw_kh_Load(sender As Object, e As EventArgs) Handles MyBase.Load
+    Private Sub wybor_tw_Load(sender As Object, e As EventArgs) Handles MyBase.Load
         lb_nazwaTW.Text = SzukanyTwNazwa
         lb_symbolTW.Text = SzukanyTwSymbol
         GTIns.Init(tx_GTNazwa, lb_GTSymbol, MagazynId, Form1.Myconn.SqlConn, GT_TwInstynkt.GTTypDok.FS, tx_GTNazwa.Width, 10, False)

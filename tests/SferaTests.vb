@@ -39,7 +39,7 @@ Public Class SferaTests
             c.GTUserHasloOdkodowaneOK = c.Navireo
             Dim s As New GT_SferaGT
             Assert.True(s.SferaStart(c, CType([Enum].Parse(GetType(InsERT.ProduktEnum), "gtaProdukt" & If(c.Navireo, "Subiekt", produkt.Key)), InsERT.ProduktEnum), Nothing, False))
-            Dim menedzery As Object() = {s.KhManager(), s.TwManager(), s.InwentaryzacjaManager(), s.SzansaSprzedManager(), s.DokManager(), s.FinManager(), s.WycBankManager(), s.DrkManager()}
+            Dim menedzery As Object() = {s.KhManager(), s.TwManager(), s.InwentaryzacjaManager(), s.SzansaSprzedManager(), s.DokManager(), s.FinManager(), s.WycBankManager(), s.DkrManager()}
             Assert.Equal(produkt.Value, String.Concat(menedzery.Select(Function(m) If(m Is Nothing, "0", "1"))))
             s.ZamknijSfera(False)
         Next
