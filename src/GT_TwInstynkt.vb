@@ -371,10 +371,10 @@ Public Class GT_TwInstynkt
         If (Linited) Then
             Kod = Asc(e.KeyChar)
             ' And binds tighter than Or, so this accepts characters from space to 254 except the
-            ' apostrophe (39), and always accepts backspace (8).
-            If (Kod >= CInt(Keys.Space) And (Kod < 255)) And (Not Kod = 39) Or (Kod = 8) Then
+            ' apostrophe (39), and always accepts backspace.
+            If (Kod >= CInt(Keys.Space) And (Kod < 255)) And (Not Kod = 39) Or (Kod = CInt(Keys.Back)) Then
                 Dim lTekst As String = Lsb_Nazwa.Text.Trim
-                If Kod = 8 Then
+                If Kod = CInt(Keys.Back) Then
                     If lTekst.Length > 0 Then
                         If Lsb_Nazwa.SelectedText.Length > 0 Then
                             lTekst = Lsb_Nazwa.Text.Replace(Lsb_Nazwa.SelectedText, "")
